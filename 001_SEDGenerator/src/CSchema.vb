@@ -403,9 +403,9 @@ Public Class CSchema
             oBook.Close(False)
             oExcel.Workbooks.Close()
             oExcel.Quit()
-            Marshal.ReleaseComObject(oExcel)
-            Marshal.ReleaseComObject(oSheet)
-            Marshal.ReleaseComObject(oBook)
+            If Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
+            If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
+            If Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
             oSheet = Nothing
             oBook = Nothing
             oExcel = Nothing
@@ -790,9 +790,9 @@ Public Class CSchema
             oBook.Close(False)
             oExcel.Workbooks.Close()
             oExcel.Quit()
-            Marshal.ReleaseComObject(oExcel)
-            Marshal.ReleaseComObject(oSheet)
-            Marshal.ReleaseComObject(oBook)
+            If Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
+            If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
+            If Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
             oSheet = Nothing
             oBook = Nothing
             oExcel = Nothing
@@ -989,9 +989,9 @@ finbuc:
             oBook.Close(False)
             oExcel.Workbooks.Close()
             oExcel.Quit()
-            Marshal.ReleaseComObject(oExcel)
-            Marshal.ReleaseComObject(oSheet)
-            Marshal.ReleaseComObject(oBook)
+            If Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
+            If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
+            If Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
             oSheet = Nothing
             oBook = Nothing
             oExcel = Nothing
@@ -1145,9 +1145,9 @@ finbuc:
             oBook.Close(False)
             oExcel.Workbooks.Close()
             oExcel.Quit()
-            Marshal.ReleaseComObject(oExcel)
-            Marshal.ReleaseComObject(oSheet)
-            Marshal.ReleaseComObject(oBook)
+            If Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
+            If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
+            If Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
             oSheet = Nothing
             oBook = Nothing
             oExcel = Nothing

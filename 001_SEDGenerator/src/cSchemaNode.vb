@@ -1,5 +1,5 @@
 ''' <summary>
-''' Sorted by pos and matched against "group¬field" strings.
+''' Sorted by pos and matched against "group.field" strings.
 ''' </summary>
 Public Class cSchemaNode
     Implements IComparable
@@ -36,7 +36,7 @@ Public Class cSchemaNode
             Dim posibleNode As String
 
             posibleNode = Convert.ToString(obj)
-            ' "Grupo¬Campo" splits into "Grupo" and "Campo". Any later separators stay in the
+            ' "Grupo.Campo" splits into "Grupo" and "Campo". Any later separators stay in the
             ' field. A string with no separator throws, because IndexOf returns -1.
             lsLeftValue = posibleNode.Substring(0, posibleNode.IndexOf(CONST_FIELDS_SEPARATOR))
             lsRightValue = posibleNode.Substring(posibleNode.IndexOf(CONST_FIELDS_SEPARATOR) + 1)
@@ -59,7 +59,7 @@ Public Class cSchemaNode
     End Function
 
     ''' <summary>
-    ''' True only for a matching "group¬field" string. A node never equals another node, not even
+    ''' True only for a matching "group.field" string. A node never equals another node, not even
     ''' itself.
     ''' </summary>
     Public Overrides Function Equals(obj As Object) As Boolean

@@ -95,7 +95,7 @@ Public Class cXSL
                                         lblTemp = lblTemp & "<xsl:value-of select=""" & relativo & contenido & """ />"
 
                                         ' A row is tested only on its data fields, never on the
-                                        ' control column 3 of the 295/215/220/225 codes.
+                                        ' control column 8 of the 295/215/220/225 codes.
                                         If tiene295 = False Or numColumn <> CONST_POS_CONTROL_XSL295 Then 'ultima columna bplog con 220 y 225
                                             If first Then
                                                 rango = rango & contenido

@@ -91,6 +91,7 @@ Public Class frmParent
                     Return
                 End Try
             End If
+            setMode()
             checkForProgramUpdates()
             ToolStripProgressBar1.Visible = True
             ToolStripProgressBar1.Value = 20
@@ -133,8 +134,6 @@ Public Class frmParent
             Next
 
             ToolStripProgressBar1.Visible = False
-
-            setMode()
 
         Catch ex As Exception
             MessageBox.Show("Error: " + ex.Message)
