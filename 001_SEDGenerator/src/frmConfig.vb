@@ -107,6 +107,7 @@ Public Class frmConfig
         Dim RootNodeFsed As XmlElement = fsedsDocument.DocumentElement
         RootNodeFsed = fsedsDocument.DocumentElement
 
+        If Me.ComBoxIdioma.SelectedIndex > 0 Then m_pa.language = m_xmllang.DocumentElement.SelectSingleNode("Language[Name='" + Me.ComBoxIdioma.Text + "']/ID").InnerText.Trim()
         If m_pa.eci_mode Then
             m_pa.GDSNProfile = "ECI;"
         End If
