@@ -126,6 +126,7 @@ Public Class frmParent
     Private Sub FRMParent_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             m_baseDataPath = Application.UserAppDataPath & "/"
+            Me.KeyPreview = True
             Dim ctl As Control
             For Each ctl In Controls
                 If TypeOf ctl Is MdiClient Then
