@@ -117,7 +117,7 @@ Public Class cXSL
                     ' The root row is written once, without a test, and is followed by the loop
                     ' that repeats every other row for each ArticuloSED.
                     If esRaiz Then
-                        flujoSalida.WriteLine(lblTemp.Trim) 'ponemos el punto final a la etiqueta
+                        flujoSalida.WriteLine(lblTemp.Trim & "<xsl:text>&#xd;</xsl:text>") 'ponemos el punto final a la etiqueta
                         flujoSalida.Write("<xsl:for-each select=""ArticuloSED"">")
                         esRaiz = False
                         relativo = ""

@@ -567,7 +567,7 @@ Public Class frmParent
 
     Private Sub GenerarCsvToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles GenerarCsvToolStripMenuItem.Click
         Try
-            BgWorkerBuildCSV.RunWorkerAsync()
+            ToolStripButton4_Click(sender, e)
         Catch ex2 As System.Xml.Xsl.XsltException
             System.Windows.Forms.MessageBox.Show(ex2.Message)
         Catch ex As Exception
