@@ -15,6 +15,11 @@ Public Class SEDWSWrapperTests
             Directory.CreateDirectory(dir)
         Next
         File.WriteAllText(Path.Combine(m_datos, "Validation.xml"), "<Validations />")
+        File.WriteAllText(Path.Combine(m_programa, "SEDGenerator.exe"), "programa nuevo")
+        File.WriteAllText(Path.Combine(m_programa, "LEEME.txt"), "notas")
+        File.SetLastWriteTime(Path.Combine(m_programa, "LEEME.txt"), DateTime.Now.AddDays(-2))
+        File.WriteAllText(Path.Combine(m_local, "LEEME.txt"), "notas")
+        File.SetLastWriteTime(Path.Combine(m_local, "LEEME.txt"), DateTime.Now.AddDays(-1))
         File.WriteAllText(Path.Combine(m_datos, "SED_GDSN.xsd"), "nuevo")
         File.WriteAllText(Path.Combine(m_local, "SED_GDSN.xsd"), "viejo")
         File.SetLastWriteTime(Path.Combine(m_local, "SED_GDSN.xsd"), DateTime.Now.AddDays(-1))
@@ -37,7 +42,6 @@ Public Class SEDWSWrapperTests
         Assert.True(ws.bajarArchivo(m_local, "SED_GDSN.xsd"))
         Assert.Equal("nuevo", File.ReadAllText(Path.Combine(m_local, "SED_GDSN.xsd")))
         Assert.Empty(ws.obtenerListadoFiltrado(m_local))
-        Assert.Empty(ws.obtenerListadoFiltradoPrograma(m_local))
     End Sub
 
     <Fact>
@@ -46,5 +50,17 @@ Public Class SEDWSWrapperTests
         Assert.False(ws.bajarArchivo(m_local, "NoExiste.xml"))
         Assert.False(ws.bajarArchivo(m_local, "../Validation.xml"))
         Assert.False(File.Exists(Path.Combine(Path.GetTempPath(), "Validation.xml")))
+    End Sub
+
+    <Fact>
+    Public Sub ElActualizadorSoloBajaLosFicherosDeProgramaMasNuevosYDentroDeSuCarpeta()
+        Dim ws As New SEDUpdater.SEDWSWrapper(URL)
+        Dim nuevos() As SEDUpdater.SEDWebservice.Archivo = ws.obtenerListadoFiltradoPrograma(m_local)
+        Assert.Equal(New String() {"SEDGenerator.exe"}, nuevos.Select(Function(a) a.Nombre).ToArray())
+        Assert.True(ws.bajarArchivoPrograma(m_local, "SEDGenerator.exe"))
+        Assert.Equal("programa nuevo", File.ReadAllText(Path.Combine(m_local, "SEDGenerator.exe")))
+        Assert.Empty(ws.obtenerListadoFiltradoPrograma(m_local))
+        Assert.False(ws.bajarArchivoPrograma(m_local, "../SEDGenerator.exe"))
+        Assert.False(File.Exists(Path.Combine(Path.GetTempPath(), "SEDGenerator.exe")))
     End Sub
 End Class

@@ -318,7 +318,7 @@ Public Class frmParent
             Next
             Dim proxyData As String = ""
             If param.proxy Then proxyData = " " & param.proxyIP & " " & param.proxyDomain & " " & param.proxyUser & " " & param.proxyPass & " " & param.proxyPort
-            Dim startinfo As New ProcessStartInfo(path & "SEDUpdater.exe", param.URLWebService & " " & """" & Application.ExecutablePath & proxyData)
+            Dim startinfo As New ProcessStartInfo(IO.Path.GetFullPath(path & "SEDUpdater.exe"), param.URLWebService & " " & """" & Application.ExecutablePath & """" & proxyData)
             Process.Start(startinfo)
             Me.Close()
         End If

@@ -54,7 +54,7 @@ Public Class SEDWSWrapper
             Dim archivoBytes() As Byte = SEDWS.descargaArchivoPrograma(archivo)
 
             ' Comprobamos que el destino queda dentro de la carpeta de la aplicación
-            Dim carpetaBase As String = Global.System.IO.Path.GetFullPath(Path).TrimEnd("\"c) + "\"
+            Dim carpetaBase As String = Global.System.IO.Path.GetFullPath(Global.System.IO.Path.GetFullPath(Path).TrimEnd("\"c) + "\")
             Dim rutaDestino As String = Global.System.IO.Path.GetFullPath(Path + "\" + archivo)
             If Not rutaDestino.StartsWith(carpetaBase, StringComparison.OrdinalIgnoreCase) Then
                 Throw New IOException("Ruta de archivo no válida: " + archivo)

@@ -29,7 +29,7 @@ Public Class mainForm
     End Sub
 
     Private Sub mainForm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
-        updateFiles()
+        UpdateWorker.RunWorkerAsync()
     End Sub
 
     Private Sub updateFiles()
