@@ -33,6 +33,18 @@ Public Class PlantillaTests
         Return New CSchema(Datos.Carpeta() & cConst.CONST_FILE_SEDPROFILE)
     End Function
 
+    ''' <summary>
+    ''' La plantilla con el campo opcional Marca elegido.
+    ''' </summary>
+    Private Shared Function plantillaConMarca() As cParams
+        Dim param As cParams = Datos.Preparar()
+        param.OptionFields = New ArrayList From {"TradeItemDescriptionInformation1.brandName"}
+        param.SaveXml()
+        Datos.ConstruirEsquemas(param)
+        Call New CSchema(Datos.Carpeta() & cConst.CONST_FILE_SEDEMPRESA).toExcel(libro())
+        Return param
+    End Function
+
     <Fact>
     Public Sub UnLibroRellenadoSeConvierteEnXmlValido()
         Dim perfil As CSchema = plantillaBasica()
@@ -101,11 +113,7 @@ Public Class PlantillaTests
 
     <Fact>
     Public Sub AlCambiarElModeloSeOfreceBorrarLaColumnaYSeInsertanLasNuevas()
-        Dim param As cParams = Datos.Preparar()
-        param.OptionFields = New ArrayList From {"TradeItemDescriptionInformation1.brandName"}
-        param.SaveXml()
-        Datos.ConstruirEsquemas(param)
-        Call New CSchema(Datos.Carpeta() & cConst.CONST_FILE_SEDEMPRESA).toExcel(libro())
+        Dim param As cParams = plantillaConMarca()
         rellenar(New String() {"8412345000019", "8400000000017", "724 - España", "Leche entera", "Marca", "CASE - Caja", "6"})
 
         param.OptionFields = New ArrayList From {"TradeItemMeasurements", "TradeItemMeasurements.netContent"}
@@ -134,11 +142,7 @@ Public Class PlantillaTests
 
     <Fact>
     Public Sub UnaColumnaQueSeDecideConservarSeQueda()
-        Dim param As cParams = Datos.Preparar()
-        param.OptionFields = New ArrayList From {"TradeItemDescriptionInformation1.brandName"}
-        param.SaveXml()
-        Datos.ConstruirEsquemas(param)
-        Call New CSchema(Datos.Carpeta() & cConst.CONST_FILE_SEDEMPRESA).toExcel(libro())
+        Dim param As cParams = plantillaConMarca()
         param.OptionFields = New ArrayList
         param.SaveXml()
         Datos.ConstruirEsquemas(param)
