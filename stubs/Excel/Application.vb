@@ -93,8 +93,6 @@ Public Class Window
 End Class
 
 Public Class Workbooks
-    Implements IEnumerable
-
     Private m_app As Application
     Private m_list As New List(Of _Workbook)
     Friend Active As _Workbook
@@ -133,10 +131,6 @@ Public Class Workbooks
         m_list.Clear()
         Active = Nothing
     End Sub
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return m_list.ToArray().GetEnumerator()
-    End Function
 End Class
 
 Public Enum XlDVType

@@ -146,12 +146,6 @@ Public Class Sheets
         End Get
     End Property
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return m_book.SheetList.Count
-        End Get
-    End Property
-
     ''' <summary>
     ''' Añade una hoja delante de Before, detrás de After o, sin ninguna, delante de la activa; la
     ''' nueva queda activa.

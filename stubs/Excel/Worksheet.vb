@@ -9,7 +9,6 @@ Public Class _Worksheet
     Friend Const MaxCol As Integer = 256
 
     Friend Book As _Workbook
-    Private m_name As String
     Friend CellMap As New Dictionary(Of Long, Cell)
     Friend HiddenRows As New HashSet(Of Integer)
     Friend ColumnWidths As New Dictionary(Of Integer, Double)
@@ -21,17 +20,10 @@ Public Class _Worksheet
 
     Friend Sub New(ByVal book As _Workbook, ByVal name As String)
         Me.Book = book
-        m_name = name
+        Me.Name = name
     End Sub
 
     Public Property Name As String
-        Get
-            Return m_name
-        End Get
-        Set(ByVal value As String)
-            m_name = value
-        End Set
-    End Property
 
     Public Property Visible As Object = XlSheetVisibility.xlSheetVisible
 
