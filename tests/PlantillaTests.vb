@@ -88,6 +88,15 @@ Public Class PlantillaTests
     End Sub
 
     <Fact>
+    Public Sub UnLibroQueNoSePuedeAbrirDaSuPropioError()
+        Dim perfil As CSchema = plantillaBasica()
+        Dim perdido As String = Datos.Carpeta() & "perdido.xls"
+        Assert.Contains("perdido.xls", perfil.GenerateXMLfromExcel(perdido, Datos.Carpeta() & cConst.CONST_FILE_XML))
+        Assert.Contains("perdido.xls", Assert.Throws(Of Exception)(Function() perfil.getDeleteFieldsExcel(perdido)).Message)
+        Assert.Contains("perdido.xls", Assert.Throws(Of Exception)(Sub() perfil.updateExcel(perdido, New ArrayList, True)).Message)
+    End Sub
+
+    <Fact>
     Public Sub LaPlantillaTieneCabecerasListasYFilasOcultas()
         plantillaBasica()
         Dim app As New Excel.ApplicationClass
@@ -108,6 +117,37 @@ Public Class PlantillaTests
         Assert.Equal(Excel.XlSheetVisibility.xlSheetHidden, aux.Visible)
         Assert.Equal("724 - España", aux.Cells(51, 3).Value)
         Assert.Equal("250 - Francia", aux.Cells(53, 3).Value)
+        app.Quit()
+    End Sub
+
+    ''' <summary>
+    ''' Un modelo con dos grupos de 244 y 3 campos obligatorios no cabe en una hoja: el segundo
+    ''' grupo y la unidad del artículo pasan a la hoja 2, que repite las columnas clave.
+    ''' </summary>
+    <Fact>
+    Public Sub UnModeloQueNoCabeEnUnaHojaSigueEnLaSegunda()
+        Dim param As cParams = Datos.Preparar()
+        Dim grupos As New Text.StringBuilder
+        For Each grupo As KeyValuePair(Of String, Integer) In New Dictionary(Of String, Integer) From {{"ExtraA", 244}, {"ExtraB", 3}}
+            grupos.Append("<xs:element name=""" & grupo.Key & """><xs:complexType><xs:sequence>")
+            For k As Integer = 1 To grupo.Value
+                grupos.Append("<xs:element name=""c" & k & """ type=""xs:string"" />")
+            Next
+            grupos.Append("</xs:sequence></xs:complexType></xs:element>")
+        Next
+        Dim comun As String = Datos.Carpeta() & cConst.CONST_FILE_SEDCOMUN
+        File.WriteAllText(comun, File.ReadAllText(comun).Replace("<xs:element name=""TradeItemUnitIndicator"">", grupos.ToString() & "<xs:element name=""TradeItemUnitIndicator"">"))
+        Datos.ConstruirEsquemas(param)
+        Call New CSchema(Datos.Carpeta() & cConst.CONST_FILE_SEDEMPRESA).toExcel(libro())
+
+        Dim app As New Excel.ApplicationClass
+        app.Workbooks.Open(libro())
+        Dim hoja As Excel._Worksheet = CType(app.ActiveWorkbook.Worksheets("GrupoDeDatos2"), Excel._Worksheet)
+        Assert.Equal("=IF(GrupoDeDatos1!A10<>"""",GrupoDeDatos1!A10,"""")", hoja.Cells(10, 1).Formula)
+        Assert.Equal("ExtraB", hoja.Cells(1, 5).Value)
+        Assert.Equal("TradeItemUnitIndicator", hoja.Cells(1, 8).Value)
+        Assert.Equal("Unidad del artículo(M)", hoja.Cells(3, 8).Value)
+        Assert.True(hoja.Cells(3, 8).MergeCells)
         app.Quit()
     End Sub
 

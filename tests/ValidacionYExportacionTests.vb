@@ -55,7 +55,8 @@ Public Class ValidacionYExportacionTests
     Public Sub ElCsvTieneLaFilaRaizYLosRegistrosConDatosDeCadaArticulo()
         Datos.Preparar()
         Dim xmlPath As String = Datos.Carpeta() & cConst.CONST_FILE_XML
-        File.WriteAllText(xmlPath, ARTICULOS)
+        ' La caja trae el contenido neto vacío: su registro 002 no tiene datos y no se escribe.
+        File.WriteAllText(xmlPath, ARTICULOS.Replace("<ChildTradeItem>", "<TradeItemMeasurements><netContent></netContent></TradeItemMeasurements><ChildTradeItem>"))
         Dim xsl As New cXSL(Datos.Carpeta() & cConst.CONST_FILE_XSL)
         xsl.csvToXSL(Datos.Carpeta() & cConst.CONST_FILE_TRANSFORM_CSV)
         Dim transform As New XslCompiledTransform

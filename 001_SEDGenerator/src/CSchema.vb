@@ -787,12 +787,12 @@ Public Class CSchema
             mens = xs.Message
         Finally
             oExcel.IgnoreRemoteRequests = False
-            oBook.Close(False)
+            If oBook IsNot Nothing Then oBook.Close(False)
             oExcel.Workbooks.Close()
             oExcel.Quit()
             If Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
-            If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
-            If Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
+            If oSheet IsNot Nothing AndAlso Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
+            If oBook IsNot Nothing AndAlso Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
             oSheet = Nothing
             oBook = Nothing
             oExcel = Nothing
@@ -986,12 +986,12 @@ finbuc:
             mens = xs.Message
         Finally
             oExcel.IgnoreRemoteRequests = False
-            oBook.Close(False)
+            If oBook IsNot Nothing Then oBook.Close(False)
             oExcel.Workbooks.Close()
             oExcel.Quit()
             If Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
-            If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
-            If Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
+            If oSheet IsNot Nothing AndAlso Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
+            If oBook IsNot Nothing AndAlso Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
             oSheet = Nothing
             oBook = Nothing
             oExcel = Nothing
@@ -1142,12 +1142,12 @@ finbuc:
             mens = xs.Message
         Finally
             oExcel.IgnoreRemoteRequests = False
-            oBook.Close(False)
+            If oBook IsNot Nothing Then oBook.Close(False)
             oExcel.Workbooks.Close()
             oExcel.Quit()
             If Marshal.IsComObject(oExcel) Then Marshal.ReleaseComObject(oExcel)
-            If Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
-            If Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
+            If oSheet IsNot Nothing AndAlso Marshal.IsComObject(oSheet) Then Marshal.ReleaseComObject(oSheet)
+            If oBook IsNot Nothing AndAlso Marshal.IsComObject(oBook) Then Marshal.ReleaseComObject(oBook)
             oSheet = Nothing
             oBook = Nothing
             oExcel = Nothing
@@ -1438,12 +1438,12 @@ finbuc:
                             Do While CType(oSheet2.Cells(1, 1).value, String).CompareTo(CType(oSheet.Cells(1, CInt(arrsheets(start - 1) - 1)).value, String)) = 0
                                 movelastField(oSheet, start, arrsheets)
                             Loop
-                            start = start + 1
-                            i = 5
-                            numsheet = 1
-                            oSheet = oSheet2
-                            namenext = oSheet.Cells(1, i).value
                         End If
+                        start = start + 1
+                        i = 1
+                        numsheet = 1
+                        oSheet = oSheet2
+                        namenext = oSheet.Cells(1, i).value
                     Catch xs As Exception
                         fin = True
                     End Try
@@ -1541,10 +1541,10 @@ finbuc:
                             ' Each row of the four key columns refers to the same row of the
                             ' matching column on sheet 1, so an item's identifying values show
                             ' beside its fields on every sheet.
-                            oSheet2.Cells(i, 1).Formula = "=SI(" & CONST_SHEET_NAME & "1!" & abcarr(iGTIN - 1) & i & "<>"""";" & CONST_SHEET_NAME & "1!" & abcarr(iGTIN - 1) & i & ";"""")"
-                            oSheet2.Cells(i, 2).Formula = "=SI(" & CONST_SHEET_NAME & "1!" & abcarr(iINFP - 1) & i & "<>"""";" & CONST_SHEET_NAME & "1!" & abcarr(iINFP - 1) & i & ";"""")"
-                            oSheet2.Cells(i, 3).Formula = "=SI(" & CONST_SHEET_NAME & "1!" & abcarr(iMCC - 1) & i & "<>"""";" & CONST_SHEET_NAME & "1!" & abcarr(iMCC - 1) & i & ";"""")"
-                            oSheet2.Cells(i, 4).Formula = "=SI(" & CONST_SHEET_NAME & "1!" & abcarr(iDES - 1) & i & "<>"""";" & CONST_SHEET_NAME & "1!" & abcarr(iDES - 1) & i & ";"""")"
+                            oSheet2.Cells(i, 1).Formula = "=IF(" & CONST_SHEET_NAME & "1!" & abcarr(iGTIN - 1) & i & "<>""""," & CONST_SHEET_NAME & "1!" & abcarr(iGTIN - 1) & i & ","""")"
+                            oSheet2.Cells(i, 2).Formula = "=IF(" & CONST_SHEET_NAME & "1!" & abcarr(iINFP - 1) & i & "<>""""," & CONST_SHEET_NAME & "1!" & abcarr(iINFP - 1) & i & ","""")"
+                            oSheet2.Cells(i, 3).Formula = "=IF(" & CONST_SHEET_NAME & "1!" & abcarr(iMCC - 1) & i & "<>""""," & CONST_SHEET_NAME & "1!" & abcarr(iMCC - 1) & i & ","""")"
+                            oSheet2.Cells(i, 4).Formula = "=IF(" & CONST_SHEET_NAME & "1!" & abcarr(iDES - 1) & i & "<>""""," & CONST_SHEET_NAME & "1!" & abcarr(iDES - 1) & i & ","""")"
 
                         Next
                         rngsheet = oSheet2.Range(oSheet2.Cells(3, 1), oSheet2.Cells(9, 4))
@@ -1774,7 +1774,7 @@ finbuc:
                                         If rep.Length > 0 Then
                                             resp = resp & rep
                                         Else
-                                            resp = resp & type
+                                            resp = resp & prev
                                         End If
                                     End If
                                 End If

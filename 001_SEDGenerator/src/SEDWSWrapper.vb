@@ -81,9 +81,9 @@ Public Class SEDWSWrapper
         Try
             Dim destino As String = rutaDestino(Path, archivo)
             Dim binario() As Byte = SEDWS.descargaArchivo(archivo) 'llamamos al Webservice y se almacena el archivo en un array de bytes
-            Dim flujo As New FileStream(destino, FileMode.Create) 'creamos el fichero.
-            flujo.Write(binario, 0, binario.Length)
-            flujo.Close()
+            Using flujo As New FileStream(destino, FileMode.Create) 'creamos el fichero.
+                flujo.Write(binario, 0, binario.Length)
+            End Using
         Catch ex As Exception
             Dim writer As New StreamWriter("log.txt", True) 'creamos el fichero de log
             writer.WriteLine(ex.StackTrace) 'escribimos el error
@@ -97,9 +97,9 @@ Public Class SEDWSWrapper
         Try
             Dim destino As String = rutaDestino(Path, archivo)
             Dim binario() As Byte = SEDWS.descargaArchivoPrograma(archivo) 'llamamos al Webservice y se almacena el archivo en un array de bytes
-            Dim flujo As New FileStream(destino, FileMode.Create) 'creamos el fichero.
-            flujo.Write(binario, 0, binario.Length)
-            flujo.Close()
+            Using flujo As New FileStream(destino, FileMode.Create) 'creamos el fichero.
+                flujo.Write(binario, 0, binario.Length)
+            End Using
         Catch ex As Exception
             Dim writer As New StreamWriter("log.txt", True) 'creamos el fichero de log
             writer.WriteLine(ex.StackTrace) 'escribimos el error

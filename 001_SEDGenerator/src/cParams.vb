@@ -161,9 +161,9 @@ Public Class cParams
 
         Dim writer As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(Me.GetType())
         Try
-            Dim fileS As FileStream = New FileStream(Application.UserAppDataPath & "/" & cConst.CONST_FILE_CONFIG, FileMode.Truncate)
-            writer.Serialize(fileS, Me)
-            fileS.Close()
+            Using fileS As FileStream = New FileStream(Application.UserAppDataPath & "/" & cConst.CONST_FILE_CONFIG, FileMode.Truncate)
+                writer.Serialize(fileS, Me)
+            End Using
         Catch ex As System.Exception
             Throw ex
         End Try
@@ -177,10 +177,10 @@ Public Class cParams
         ' any constructor with parameters.
         Dim reader As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(cParams))
         Try
-            Dim fileS As FileStream = New FileStream(Application.UserAppDataPath & "/" & cConst.CONST_FILE_CONFIG, FileMode.Open, FileAccess.Read)
-            Dim oParams As cParams = CType(reader.Deserialize(fileS), cParams)
-            fileS.Close()
-            Return oParams
+            Using fileS As FileStream = New FileStream(Application.UserAppDataPath & "/" & cConst.CONST_FILE_CONFIG, FileMode.Open, FileAccess.Read)
+                Dim oParams As cParams = CType(reader.Deserialize(fileS), cParams)
+                Return oParams
+            End Using
         Catch ex As System.Exception
             Throw ex
         End Try

@@ -24,7 +24,7 @@ Public Class cXSL
             fichero = New StreamReader(pPathcsv)
             Dim flujoSalida As StreamWriter
             flujoSalida = New StreamWriter(m_path, False, System.Text.Encoding.UTF8)
-            flujoSalida.WriteLine("<?xml version=""1.0"" encoding=""ISO-8859-1"" ?>")
+            flujoSalida.WriteLine("<?xml version=""1.0"" encoding=""UTF-8"" ?>")
             flujoSalida.WriteLine("<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform"">")
             flujoSalida.WriteLine("<xsl:output method=""text"" encoding=""UTF-8""/>")
             flujoSalida.Write("<xsl:template match=""/FicheroSED"">")
@@ -101,9 +101,8 @@ Public Class cXSL
                                                 rango = rango & contenido
                                                 first = False
                                             Else
-                                                ' Fields A and B give the test "A or B!=''", which
-                                                ' XPath reads as A or (B!='').
-                                                rango = rango & " or " & contenido
+                                                ' Fields A and B give the test "A!='' or B!=''".
+                                                rango = rango & "!='' or " & contenido
                                             End If
                                         End If
                                     End If
@@ -140,6 +139,8 @@ Public Class cXSL
                     numRow = numRow + 1
                 End While
             Catch ex As Exception
+                fichero.Close()
+                flujoSalida.Close()
                 Throw ex
             End Try
             flujoSalida.WriteLine("</xsl:for-each>")

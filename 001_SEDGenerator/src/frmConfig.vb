@@ -99,7 +99,7 @@ Public Class frmConfig
     End Sub
 
     'guarda la configuracion tree
-    Private Sub guardarTree()
+    Private Function guardarTree() As Boolean
         Dim arr As ArrayList
         Dim arrRel As ArrayList
         Dim fsedsDocument As XmlDocument = New XmlDocument()
@@ -108,6 +108,7 @@ Public Class frmConfig
         RootNodeFsed = fsedsDocument.DocumentElement
 
         If Me.ComBoxIdioma.SelectedIndex > 0 Then m_pa.language = m_xmllang.DocumentElement.SelectSingleNode("Language[Name='" + Me.ComBoxIdioma.Text + "']/ID").InnerText.Trim()
+        m_pa.GDSNProfile = ""
         If m_pa.eci_mode Then
             m_pa.GDSNProfile = "ECI;"
         End If
@@ -118,7 +119,7 @@ Public Class frmConfig
             ' one Extension. A missing one leaves nodeExtensionFsed as Nothing.
             Dim nodeExtensionFsed As XmlNode = RootNodeFsed.SelectSingleNode("Extension[Name='" + Convert.ToString(ListBoxPro.Items.Item(pos)) + "']")
             Dim nodeIdFsed As XmlNode = nodeExtensionFsed.SelectSingleNode("ID")
-            m_pa.GDSNProfile = m_pa.GDSNProfile + nodeIdFsed.InnerText.Trim() + ";"
+            If Not m_pa.GDSNProfile.Contains(nodeIdFsed.InnerText.Trim() + ";") Then m_pa.GDSNProfile = m_pa.GDSNProfile + nodeIdFsed.InnerText.Trim() + ";"
         Next
 
 
@@ -205,17 +206,17 @@ Public Class frmConfig
         Try
             m_pa.RowsExcel = Convert.ToInt32(TxtRowsExcel.Text)
             ' Fewer than 100 rows is raised to 100; for example, "50" becomes 100. Non-numeric
-            ' text shows the message and returns before SaveXml.
+            ' text shows the message and returns False before SaveXml, so the dialog stays open.
             If m_pa.RowsExcel < 100 Then m_pa.RowsExcel = 100
         Catch ex As Exception
             MessageBox.Show("El número de artículos en catálogo debe ser numérico", "Error")
-            Exit Sub
+            Return False
         End Try
 
 
         m_pa.SaveXml()
-
-    End Sub
+        Return True
+    End Function
 
 
     'aplica cambios de profile
@@ -274,6 +275,7 @@ Public Class frmConfig
             End If
             _fileOrig.CopyTo(m_baseDataPath + cConst.CONST_FILE_SEDPROFILE, True)
         Else
+            File.Copy(m_baseDataPath + cConst.CONST_FILE_SEDCOMUN, m_baseDataPath + cConst.CONST_FILE_SEDPROFILE, True)
             Dim sc As New CSchema(m_baseDataPath + cConst.CONST_FILE_SEDPROFILE)
             ' An ID is read only while the next ";" lies past position 0.
             While where > 0
@@ -309,8 +311,8 @@ Public Class frmConfig
                 End If
                 where = profiles.IndexOf(";")
             End While
-            ' Mandatory fields of every listed profile are merged into the profile schema before
-            ' loadFields reads it.
+            ' Mandatory fields of every listed profile are merged into a fresh copy of the common
+            ' schema before loadFields reads it.
             sc.saveSchematoFile()
         End If
     End Sub
@@ -374,9 +376,9 @@ Public Class frmConfig
 
                 If gr.StartsWith("Extension") Then extensions = True Else extensions = False
 
-                ' A group is judged only when the next group begins. The previous group is kept if
-                ' the search is empty, its caption contains the text, or one of its fields
-                ' matched. Otherwise it is removed.
+                ' A group is judged when the next group begins, and the last one after the loop.
+                ' It is kept if the search is empty, its caption contains the text, or one of its
+                ' fields matched. Otherwise it is removed.
                 If grAnt <> gr Then
 
                     If Not searched Then
@@ -455,6 +457,9 @@ Public Class frmConfig
 
                 grAnt = gr
             Next
+            If Not searched AndAlso nodegr IsNot Nothing Then
+                If nodegr.Text.ToUpper().Contains(TxtSearchFields.Text.Trim().ToUpper()) Then nodegr.BackColor = Color.YellowGreen Else nodegr.Remove()
+            End If
 
             ' Only the first load passes True; searches and profile changes keep arrTemp for later
             ' rebuilds.
@@ -477,15 +482,14 @@ Public Class frmConfig
         ' Setting Checked in code raises AfterCheck with Action Unknown. Only user clicks are
         ' handled here, so the forced re-checks below do not re-enter this block.
         If e.Action <> TreeViewAction.Unknown Then
-            If e.Node.NodeFont IsNot Nothing Then
-                If e.Node.NodeFont.Style = FontStyle.Italic Then
-                    ' Italic marks a mandatory node, so a user click cannot clear it.
-                    e.Node.Checked = True
-                End If
+            ' Italic marks a mandatory node, so a user click cannot clear it. Mono gives every
+            ' node the tree's font, so the style is what tells them apart.
+            If e.Node.NodeFont IsNot Nothing AndAlso e.Node.NodeFont.Style = FontStyle.Italic Then
+                e.Node.Checked = True
             Else
-                ' Changes are recorded in arrTemp only while search text is present. Tags are
-                ' added once, and an empty tag is never recorded.
-                If Not TxtSearchFields.Text.Trim().Length = 0 And arrTemp IsNot Nothing Then
+                ' Changes are recorded in arrTemp whenever it is set, after a search or a profile
+                ' change. Tags are added once, and an empty tag is never recorded.
+                If arrTemp IsNot Nothing Then
                     If e.Node.Checked Then
                         If Not Convert.ToString(e.Node.Tag).Length = 0 Then
                             If Not arrTemp.Contains(Convert.ToString(e.Node.Tag)) Then
@@ -538,7 +542,7 @@ Public Class frmConfig
         If TxtSearchFields.Text.Trim().Length > 0 Then
             doClearSearch()
         End If
-        guardarTree()
+        If Not guardarTree() Then Exit Sub
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Close()
     End Sub
@@ -552,12 +556,10 @@ Public Class frmConfig
 
     Private Sub TreeViewExtensions_AfterCheck(ByVal sender As System.Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeViewExtensions.AfterCheck
         If e.Action <> TreeViewAction.Unknown Then
-            If e.Node.NodeFont IsNot Nothing Then
-                If e.Node.NodeFont.Style = FontStyle.Italic Then
-                    e.Node.Checked = True
-                End If
+            If e.Node.NodeFont IsNot Nothing AndAlso e.Node.NodeFont.Style = FontStyle.Italic Then
+                e.Node.Checked = True
             Else
-                If Not TxtSearchFields.Text.Trim().Length = 0 And arrTemp IsNot Nothing Then
+                If arrTemp IsNot Nothing Then
                     If e.Node.Checked Then
                         If Not Convert.ToString(e.Node.Tag).Length = 0 Then
                             If Not arrTemp.Contains(Convert.ToString(e.Node.Tag)) Then

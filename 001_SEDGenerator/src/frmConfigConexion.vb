@@ -32,10 +32,12 @@ Public Class frmConfigConexion
         If txtPuertoProxy.Text.Trim.Length > 0 Then
             ' On bad input, Exit Sub returns before SaveXml, so nothing is written to disk and the
             ' dialog stays open.
-            If Not Int32.TryParse(txtPuertoProxy.Text, m_pa.proxyPort) Then
+            Dim puerto As Integer
+            If Not Int32.TryParse(txtPuertoProxy.Text, puerto) Then
                 MessageBox.Show("Puerto incorrecto", "ERROR", MessageBoxButtons.OK)
                 Exit Sub
             End If
+            m_pa.proxyPort = puerto
         End If
 
         m_pa.proxyDomain = txtDomainProxy.Text

@@ -32,6 +32,6 @@ Public Class frmMessages
     End Sub
 
     Private Sub ButPorta_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButPorta.Click
-        Clipboard.SetText(TxtRes.Text)
+        If TxtRes.Text.Length > 0 Then Clipboard.SetText(TxtRes.Text)
     End Sub
 End Class

@@ -93,6 +93,8 @@ Public Class frmParent
             End If
             setMode()
             checkForProgramUpdates()
+            ' checkForProgramUpdates closes the form when it starts the updater.
+            If Me.IsDisposed Then Return
             ToolStripProgressBar1.Visible = True
             ToolStripProgressBar1.Value = 20
             ToolStripStatusLabel1.Visible = True
@@ -397,7 +399,6 @@ Public Class frmParent
             If arrErr.Count > 0 Or msgError.Length > 0 Then
                 worker.ReportProgress(100, "")
                 If msgError.Length > 0 Then
-                    arrErr.Clear()
                     If arrErr.Count = 0 Then
                         arrErr.Add(msgError)
                     Else
@@ -476,6 +477,7 @@ Public Class frmParent
 
         Catch ex As Exception
             System.Windows.Forms.MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK)
+            arrErr = New ArrayList From {ex.Message}
         End Try
     End Sub
 
@@ -546,6 +548,7 @@ Public Class frmParent
             m_openexcel = False
             Dim app As New Excel.Application
             Shell(app.Path & "/Excel.exe """ & m_baseDataPath & cConst.CONST_FILE_EXCEL & """", AppWinStyle.MaximizedFocus)
+            app.Quit()
             app = Nothing
         End If
     End Sub
@@ -738,6 +741,7 @@ Public Class frmParent
             If doOpen Then
                 Dim app As New Excel.Application
                 Shell(app.Path & "/Excel.exe """ & m_baseDataPath & cConst.CONST_FILE_EXCEL & """", AppWinStyle.MaximizedFocus)
+                app.Quit()
                 app = Nothing
             End If
         End If
