@@ -61,11 +61,11 @@ Public Class SEDWSWrapper
             End If
 
             'Creamos el archivo
-            Dim MyFile As New FileStream(rutaDestino, FileMode.Create)
-            ' Lo volcamos a disco
-            MyFile.Write(archivoBytes, 0, archivoBytes.Length)
-            ' Cerramos
-            MyFile.Close()
+            Using MyFile As New FileStream(rutaDestino, FileMode.Create)
+                ' Lo volcamos a disco
+                MyFile.Write(archivoBytes, 0, archivoBytes.Length)
+                ' Cerramos
+            End Using
         Catch ex As Exception
             Dim error_log As New System.IO.StreamWriter("log.txt", True)
             error_log.WriteLine(ex.StackTrace)
