@@ -292,7 +292,7 @@ Public Class CSchema
         Dim oSheet As Microsoft.Office.Interop.Excel._Worksheet
         Dim oBook As Microsoft.Office.Interop.Excel._Workbook
         Dim oExcel As Microsoft.Office.Interop.Excel.Application
-        Dim rowsheet As Long = 1
+        Dim colsheet As Long = 1
         Dim numsheets As Integer = 1
         oParams = New cParams
         oParams = oParams.LoadParam
@@ -360,18 +360,17 @@ Public Class CSchema
                                                     While senum3.MoveNext()
                                                         childElement4 = CType(senum3.Current, XmlSchemaElement)
                                                         If childElement4.MinOccurs > 0L Then
-                                                            ' rowsheet is the column number on the current
-                                                            ' sheet. The field's O/M flag comes from
+                                                            ' The field's O/M flag comes from
                                                             ' OptionFields holding "group" & separator &
                                                             ' "field". The group's flag comes from OptionFields
                                                             ' holding the group name.
-                                                            writedatatoExcel(oSheet, dic, rowsheet, childElement3, childElement4, oParams.OptionFields.Contains(childElement3.Name & CONST_FIELDS_SEPARATOR & childElement4.Name), True, numsheets, oParams.RowsExcel, optionfield)
-                                                            rowsheet = rowsheet + 1
-                                                            ' Column CONST_NUM_ROWS_CELLS is never used. At that
+                                                            writedatatoExcel(oSheet, dic, colsheet, childElement3, childElement4, oParams.OptionFields.Contains(childElement3.Name & CONST_FIELDS_SEPARATOR & childElement4.Name), True, numsheets, oParams.RowsExcel, optionfield)
+                                                            colsheet = colsheet + 1
+                                                            ' Column CONST_NUM_COLS_SHEET is never used. At that
                                                             ' count a new sheet is added after the current one
                                                             ' and filling restarts at column 1.
-                                                            If rowsheet >= CONST_NUM_ROWS_CELLS Then
-                                                                rowsheet = 1
+                                                            If colsheet >= CONST_NUM_COLS_SHEET Then
+                                                                colsheet = 1
                                                                 oSheet = oBook.Worksheets.Add(, oSheet, , )
                                                                 numsheets = numsheets + 1
                                                                 oSheet.Name = CONST_SHEET_NAME & numsheets
@@ -420,7 +419,7 @@ Public Class CSchema
     ''' Finds the group and then the field by name, using the first group with that name, and
     ''' writes that column. Nothing is written when either name is not found.
     ''' </summary>
-    Private Sub writedatatoExcel(ByRef oSheet As Microsoft.Office.Interop.Excel._Worksheet, ByRef dic As cDictionary, ByVal ccol As Integer, ByVal groupname As String, ByVal fieldname As String, ByVal optinalfield As Boolean, ByVal isnew As Boolean, ByVal numSheets As Integer, ByVal numrowscell As Long, ByVal optionalgroup As Boolean)
+    Private Sub writedatatoExcel(ByRef oSheet As Microsoft.Office.Interop.Excel._Worksheet, ByRef dic As cDictionary, ByVal ccol As Integer, ByVal groupname As String, ByVal fieldname As String, ByVal optionalfield As Boolean, ByVal isnew As Boolean, ByVal numSheets As Integer, ByVal numrowscell As Long, ByVal optionalgroup As Boolean)
         Dim complextype As XmlSchemaComplexType
         Dim childElement1 As XmlSchemaElement
         'Recorremos el Schema para obtener el grupo de campos
@@ -469,7 +468,7 @@ Public Class CSchema
                                                 While senum3.MoveNext()
                                                     childElement4 = CType(senum3.Current, XmlSchemaElement)
                                                     If childElement4.Name.CompareTo(fieldname) = 0 Then
-                                                        writedatatoExcel(oSheet, dic, ccol, childElement3, childElement4, optinalfield, isnew, numSheets, numrowscell, optionalgroup)
+                                                        writedatatoExcel(oSheet, dic, ccol, childElement3, childElement4, optionalfield, isnew, numSheets, numrowscell, optionalgroup)
                                                         Exit Sub
                                                     End If
                                                 End While
@@ -490,7 +489,7 @@ Public Class CSchema
     ''' numRowsExcel. isnew True sets the data format. False only removes validation and leaves
     ''' formats and data in place.
     ''' </summary>
-    Private Sub writedatatoExcel(ByRef oSheet As Microsoft.Office.Interop.Excel._Worksheet, ByRef dic As cDictionary, ByVal ccol As Integer, ByVal childElement2 As XmlSchemaElement, ByVal childElement3 As XmlSchemaElement, ByVal optinalfield As Boolean, ByVal isnew As Boolean, ByVal numSheet As Integer, ByVal numRowsExcel As Long, ByVal optionalgroup As Boolean)
+    Private Sub writedatatoExcel(ByRef oSheet As Microsoft.Office.Interop.Excel._Worksheet, ByRef dic As cDictionary, ByVal ccol As Integer, ByVal childElement2 As XmlSchemaElement, ByVal childElement3 As XmlSchemaElement, ByVal optionalfield As Boolean, ByVal isnew As Boolean, ByVal numSheet As Integer, ByVal numRowsExcel As Long, ByVal optionalgroup As Boolean)
         oSheet.Cells(1, ccol) = childElement2.Name
         oSheet.Cells(2, ccol) = childElement3.Name
         oSheet.Cells(5, ccol) = dic.getDictionaryEntry(childElement2.Name, childElement3.Name)
@@ -610,7 +609,7 @@ Public Class CSchema
         oSheet.Cells(4, ccol) = textdefgroup
         oSheet.Cells(4, ccol).WrapText = True
         ' Row 9 shows O only when OptionFields lists this group and field pair.
-        If optinalfield Then
+        If optionalfield Then
             oSheet.Cells(9, ccol) = "O"
         Else
             oSheet.Cells(9, ccol) = "M"
@@ -852,21 +851,20 @@ Public Class CSchema
                 Throw New Exception("No se tiene acceso al fichero Excel de salida, si lo tiene abierto ciérrelo, si no revise el fichero Excel.")
             End If
 
-            For Each g As String In deleteFields
+            For Each gf As String In deleteFields
 
+                Dim g As String
                 Dim f As String
                 Dim num As Integer
                 Dim gnum As Integer
-                Dim gf As String = g
-                ' Entries come from getDeleteFieldsExcel as group, separator, field: f
-                ' receives the group and g the field. An entry without CONST_FIELDS_SEPARATOR
-                ' makes Substring throw, which aborts the update.
-                f = gf.Substring(0, gf.IndexOf(CONST_FIELDS_SEPARATOR))
-                g = gf.Substring(gf.IndexOf(CONST_FIELDS_SEPARATOR) + 1)
+                ' Entries come from getDeleteFieldsExcel as group, separator, field. An entry
+                ' without CONST_FIELDS_SEPARATOR makes Substring throw, which aborts the update.
+                g = gf.Substring(0, gf.IndexOf(CONST_FIELDS_SEPARATOR))
+                f = gf.Substring(gf.IndexOf(CONST_FIELDS_SEPARATOR) + 1)
                 gnum = 1
                 ' gnum must start at 1 each time, because existsinExcel leaves in it the sheet
                 ' number where the column was found.
-                num = existsinExcel(oSheet, f, g, gnum)
+                num = existsinExcel(oSheet, g, f, gnum)
                 If num > 0 Then
                     oSheet.Application.Worksheets(CONST_SHEET_NAME & gnum).Columns(num).Delete(Microsoft.Office.Interop.Excel.XlDeleteShiftDirection.xlShiftToLeft)
                 End If
@@ -923,8 +921,8 @@ Public Class CSchema
                     'Si no existe lo insertamos en la primera hoja y pasaremos la última columna de la última hoja a la primera hoja si está completa
                     If c2 = 0 Then
                         'pasaremos la última columna de la última hoja a la primera hoja si está completa
-                        If CInt(arrSheets(numsheet - 1)) >= CONST_NUM_ROWS_CELLS Then
-                            ' Counts are first-free-column values, so CONST_NUM_ROWS_CELLS
+                        If CInt(arrSheets(numsheet - 1)) >= CONST_NUM_COLS_SHEET Then
+                            ' Counts are first-free-column values, so CONST_NUM_COLS_SHEET
                             ' means the sheet is full. Its last column is pushed to the next
                             ' sheet before the insert.
                             movelastField(oSheet, numsheet, arrSheets)
@@ -954,10 +952,10 @@ Public Class CSchema
                 End If
 finbuc:
                 col = col + 1
-                ' Column CONST_NUM_ROWS_CELLS is never used, the same rule toExcel follows.
+                ' Column CONST_NUM_COLS_SHEET is never used, the same rule toExcel follows.
                 ' The cursor restarts at 1 on the next sheet, which gets a count of 0 when it
                 ' has to be created.
-                If col >= CONST_NUM_ROWS_CELLS Then
+                If col >= CONST_NUM_COLS_SHEET Then
                     col = 1
                     numsheet = numsheet + 1
 
@@ -1094,7 +1092,7 @@ finbuc:
                         valanter = CType(oSheet.Cells(1, col).Value, String)
                         col = col + 1
                         'Siguiente hoja en caso de necesitarlo
-                        If col >= CONST_NUM_ROWS_CELLS Then
+                        If col >= CONST_NUM_COLS_SHEET Then
                             col = 5
                             numsheet = numsheet + 1
                             oSheet = CType(oSheet.Application.Worksheets.Item(CONST_SHEET_NAME & numsheet), Microsoft.Office.Interop.Excel._Worksheet)
@@ -1181,7 +1179,7 @@ finbuc:
     End Function
 
     ''' <summary>
-    ''' Devuelve el número de columnas informadas en la fila 1, si se llena la hoja devuelve el número máximo CONST_NUM_ROWS_CELLS para saber si se tienen que insertar en otra hoja
+    ''' Devuelve el número de columnas informadas en la fila 1, si se llena la hoja devuelve el número máximo CONST_NUM_COLS_SHEET para saber si se tienen que insertar en otra hoja
     ''' </summary>
     ''' <param name="oSheet">hoja con entrada XML</param>
     ''' <returns>numero de columnas</returns>
@@ -1190,8 +1188,8 @@ finbuc:
         Dim num As Long = 0
         Do Until oSheet.Cells(1, num).Value Is Nothing
             num = num + 1
-            If num = CONST_NUM_ROWS_CELLS Then
-                Return CONST_NUM_ROWS_CELLS
+            If num = CONST_NUM_COLS_SHEET Then
+                Return CONST_NUM_COLS_SHEET
             End If
         Loop
         Return num
@@ -1284,9 +1282,9 @@ finbuc:
 
     ''' <summary>
     ''' Fills arrEx with one entry per consecutive field sheet, starting at sheet 1. Each entry
-    ''' is the first column whose row-1 cell is empty, or CONST_NUM_ROWS_CELLS when the row is
+    ''' is the first column whose row-1 cell is empty, or CONST_NUM_COLS_SHEET when the row is
     ''' full. Sheet 1 is scanned from column 1 and later sheets from column 5. Example: sheet 1
-    ''' full and sheet 2 with fields in columns 5 to 9 gives (CONST_NUM_ROWS_CELLS, 10). The
+    ''' full and sheet 2 with fields in columns 5 to 9 gives (CONST_NUM_COLS_SHEET, 10). The
     ''' scan stops at the first sheet number that does not exist, so sheets must be numbered
     ''' without gaps.
     ''' </summary>
@@ -1313,7 +1311,7 @@ finbuc:
                 ' A cell holding an empty string ends the sheet just as an empty cell does.
                 If CType(oSheet.Cells(1, i).Value, String).Length > 0 Then
                     i = i + 1
-                    If i >= CONST_NUM_ROWS_CELLS Then
+                    If i >= CONST_NUM_COLS_SHEET Then
                         arrEx.Add(i)
                         i = 5
                         numsheet = numsheet + 1
@@ -1354,15 +1352,15 @@ finbuc:
         Dim fin As Boolean = False
         Dim namenext As String = ""
         Dim start As Integer = 1
-        Dim numsheet As Integer
-        'Reordenamos las sheets poniendolas a CONST_NUM_ROWS_CELLS filas antes de insertar en una nueva sheet, si no se llega se pasan los de la última hoja a la anterior (máximo 3 columnas),
+        Dim colgroup As Integer
+        'Reordenamos las sheets poniendolas a CONST_NUM_COLS_SHEET columnas antes de insertar en una nueva sheet, si no se llega se pasan los de la última hoja a la anterior (máximo 3 columnas),
         '   esto se comprueba en la función ya que si la hoja está completa no hace nada
         If arrsheets.Count > 1 Then
             For i = 0 To arrsheets.Count - 2
 
                 ' Each pass pulls one column from the start of sheet i + 2 onto the end of
                 ' sheet i + 1, until sheet i + 1 is full.
-                Do While CInt(arrsheets(i)) < CONST_NUM_ROWS_CELLS And arrsheets(i + 1) > 0
+                Do While CInt(arrsheets(i)) < CONST_NUM_COLS_SHEET And arrsheets(i + 1) > 0
                     movefirstField(oSheet, i, arrsheets)
                 Loop
 
@@ -1370,7 +1368,7 @@ finbuc:
 
         End If
         start = 1
-        numsheet = 1
+        colgroup = 1
         fin = False
         i = 1
         oSheet = CType(oSheet.Application.Worksheets(CONST_SHEET_NAME & start), Microsoft.Office.Interop.Excel._Worksheet)
@@ -1381,10 +1379,9 @@ finbuc:
         oSheet2 = oSheet
         Do While (Not fin)
             If oSheet.Cells(1, i).value Is Nothing Then
-                ' numsheet holds the first column of the current group run, not a sheet
-                ' number. Rows 3 and 4 are merged across that run so the group label spans its
-                ' fields.
-                mergerange = oSheet.Range(oSheet.Cells(3, numsheet), oSheet.Cells(3, (i - 1)))
+                ' Rows 3 and 4 are merged across the current group run, from colgroup, so the
+                ' group label spans its fields.
+                mergerange = oSheet.Range(oSheet.Cells(3, colgroup), oSheet.Cells(3, (i - 1)))
                 mergerange.Merge()
                 mergerange.HorizontalAlignment = Microsoft.Office.Interop.Excel.Constants.xlCenter
                 Try
@@ -1399,11 +1396,11 @@ finbuc:
                 Catch xe As Exception
 
                 End Try
-                mergerange = oSheet.Range(oSheet.Cells(4, numsheet), oSheet.Cells(4, (i - 1)))
+                mergerange = oSheet.Range(oSheet.Cells(4, colgroup), oSheet.Cells(4, (i - 1)))
                 mergerange.Merge()
                 fin = True
             ElseIf CType(oSheet.Cells(1, i).Value, String).CompareTo(namenext) <> 0 Then
-                mergerange = oSheet.Range(oSheet.Cells(3, numsheet), oSheet.Cells(3, (i - 1)))
+                mergerange = oSheet.Range(oSheet.Cells(3, colgroup), oSheet.Cells(3, (i - 1)))
                 mergerange.Merge()
                 mergerange.HorizontalAlignment = Microsoft.Office.Interop.Excel.Constants.xlCenter
                 Try
@@ -1418,16 +1415,16 @@ finbuc:
                 Catch xe As Exception
 
                 End Try
-                mergerange = oSheet.Range(oSheet.Cells(4, numsheet), oSheet.Cells(4, (i - 1)))
+                mergerange = oSheet.Range(oSheet.Cells(4, colgroup), oSheet.Cells(4, (i - 1)))
                 mergerange.Merge()
-                numsheet = i
+                colgroup = i
                 namenext = oSheet.Cells(1, i).Value
             End If
             'recorremos la tabla, si está vacio utilizamos las siguientes filas
 
             If Not fin Then
                 i = i + 1
-                If i >= CONST_NUM_ROWS_CELLS Then
+                If i >= CONST_NUM_COLS_SHEET Then
                     Try
                         oSheet2 = CType(oSheet.Application.Worksheets(CONST_SHEET_NAME & (start + 1)), Microsoft.Office.Interop.Excel._Worksheet)
                         ' At this point column 1 of the next sheet holds its first field. When
@@ -1441,7 +1438,7 @@ finbuc:
                         End If
                         start = start + 1
                         i = 1
-                        numsheet = 1
+                        colgroup = 1
                         oSheet = oSheet2
                         namenext = oSheet.Cells(1, i).value
                     Catch xs As Exception
@@ -1657,7 +1654,7 @@ finbuc:
                             End If
                         End If
                         ind = ind + 1
-                        If ind >= CONST_NUM_ROWS_CELLS Then
+                        If ind >= CONST_NUM_COLS_SHEET Then
                             ind = 1
                             numsheet = numsheet + 1
                             Try

@@ -62,7 +62,7 @@ Public Class cConst
 
     Public Shared CONST_INI_XML As Integer = 10
 
-    Public Shared CONST_NUM_ROWS_CELLS As Integer = 250
+    Public Shared CONST_NUM_COLS_SHEET As Integer = 250
 
     Public Shared CONST_POS_CONTROL_XSL As Integer = 5
     ''' <summary>

@@ -16,7 +16,7 @@ Public Class cParams
     Private m_GDSNProfile As String
 
     Private m_optionFields As ArrayList
-    Private m_ShowAlert As Boolean
+    Private m_dontShowAlert As Boolean
     Private m_proxy As Boolean
     Private m_proxyIP As String
     Private m_proxyPort As Integer
@@ -133,15 +133,12 @@ Public Class cParams
             m_proxyPass = Value
         End Set
     End Property
-    ''' <summary>
-    ''' The field holds the DontShowAlert value as given, with no inversion.
-    ''' </summary>
     Public Property DontShowAlert() As Boolean
         Get
-            Return m_ShowAlert
+            Return m_dontShowAlert
         End Get
         Set(ByVal Value As Boolean)
-            m_ShowAlert = Value
+            m_dontShowAlert = Value
         End Set
     End Property
     Public Property eci_mode() As Boolean

@@ -51,13 +51,13 @@ Public Class cXSL
                     esRaiz = False
                     tiene295 = False
                     cell = linea.Split(";")
-                    For Each llibre As String In cell
+                    For Each celda As String In cell
                         Dim contenido As String
                         'Buscamos si tiene root
                         If numColumn = 1 Then
                             ' Pads to three digits: "5" gives "005", "1234" gives "234", and an
                             ' empty code gives "000", so a blank code also counts as root.
-                            lblTemp = "000" & llibre.Trim 'rellenamos con ceros a la izquierda para que todos siempre ocupen 3
+                            lblTemp = "000" & celda.Trim 'rellenamos con ceros a la izquierda para que todos siempre ocupen 3
                             lblTemp = lblTemp.Substring(lblTemp.Length - 3) 'obtenemos el campo con los ultimos 3 caracteres
                             If lblTemp.CompareTo("000") = 0 Then
                                 esRaiz = True
@@ -72,7 +72,7 @@ Public Class cXSL
                         Else
 
                             If numColumn < CONST_POS_CONTROL_XSL Then
-                                contenido = llibre.Trim
+                                contenido = celda.Trim
                                 lblTemp = lblTemp & ","
                                 If contenido.StartsWith("#") Then
                                     lblTemp = lblTemp & contenido.Substring(1, contenido.Length - 2).Trim
@@ -82,7 +82,7 @@ Public Class cXSL
                                 End If
                             Else
 
-                                contenido = llibre.Trim
+                                contenido = celda.Trim
                                 ' Empty columns add nothing, not even a comma.
                                 If contenido.Length > 0 Then
                                     lblTemp = lblTemp & ","

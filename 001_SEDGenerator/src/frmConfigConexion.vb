@@ -7,7 +7,7 @@ Public Class frmConfigConexion
     Public changesextensions As String
     Public changeprofile As String
 
-	Private Sub frmConfig_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+	Private Sub frmConfigConexion_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
 		m_pa = New cParams
 		m_pa = m_pa.LoadParam()

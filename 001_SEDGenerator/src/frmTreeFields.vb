@@ -103,7 +103,7 @@ Public Class frmTreeFields
         m_baseDataPath = path
     End Sub
 
-    Private Sub ButSel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButSave.Click
+    Private Sub ButSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButSave.Click
         guardarTree()
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()

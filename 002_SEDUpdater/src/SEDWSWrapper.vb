@@ -14,9 +14,9 @@ Public Class SEDWSWrapper
     End Sub
 
     Public Sub setProxy(ByVal ip As String, ByVal domain As String, ByVal user As String, ByVal pass As String, Optional ByVal port As Integer = 80)
-        Dim ProxyCredentail As New NetworkCredential(user, pass, domain)
+        Dim ProxyCredential As New NetworkCredential(user, pass, domain)
         Dim ProxyConfigured As New WebProxy(ip, port)
-        ProxyConfigured.Credentials = ProxyCredentail
+        ProxyConfigured.Credentials = ProxyCredential
         SEDWS.Proxy = ProxyConfigured
     End Sub
 
