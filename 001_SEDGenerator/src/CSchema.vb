@@ -301,7 +301,7 @@ Public Class CSchema
         oExcel = New Microsoft.Office.Interop.Excel.ApplicationClass
         ' Alerts are off so that sheet deletions and a SaveAs over an existing file do not
         ' wait on a prompt.
-        oExcel.DisplayAlerts = 0
+        oExcel.DisplayAlerts = False
         ' IgnoreRemoteRequests keeps files opened by other programs from being routed into
         ' this instance. The Finally block resets it on every path.
         oExcel.IgnoreRemoteRequests = True
@@ -614,7 +614,7 @@ Public Class CSchema
         Else
             oSheet.Cells(9, ccol) = "M"
         End If
-        crange = CType(oSheet.Range(oSheet.Cells(3, ccol), oSheet.Cells(9, ccol)), Microsoft.Office.Interop.Excel.Range)
+        crange = oSheet.Range(oSheet.Cells(3, ccol), oSheet.Cells(9, ccol))
         crange.Interior.ColorIndex = 19
         Try
             ' Border indices are XlBordersIndex values: 7 left, 8 top, 9 bottom, 10 right, 12
@@ -740,7 +740,6 @@ Public Class CSchema
         Dim arrNodes As ArrayList
         Dim arrDels As New ArrayList
         Dim col As Integer
-        Dim numsheet As Integer = 1
         arrNodes = getMandatoryFields(False)
         ' ArrayList.Sort needs cSchemaNode to implement IComparable.
         arrNodes.Sort()
@@ -754,7 +753,7 @@ Public Class CSchema
             Dim arrsheets As New ArrayList
             getSheetsLength(oSheet, arrsheets)
 
-            Dim i As Integer = 1
+            Dim i As Integer
             For i = 0 To arrsheets.Count - 1
                 Try
                     oSheet = CType(oBook.Worksheets.Item(CONST_SHEET_NAME & (i + 1)), Microsoft.Office.Interop.Excel._Worksheet)
@@ -825,7 +824,7 @@ Public Class CSchema
             oExcel.Workbooks.Open(pPathOut)
             oBook = oExcel.ActiveWorkbook
             oSheet = CType(oBook.Worksheets.Item(CONST_SHEET_NAME & numsheet), Microsoft.Office.Interop.Excel._Worksheet)
-            oSheet.Cells(10, 1).Select()
+            oSheet.Cells(CONST_INI_XML, 1).Select()
 
             getSheetsLength(oSheet, arrSheets)
             Dim i As Long
@@ -1120,7 +1119,6 @@ finbuc:
                 numsheet = 1
 
                 Dim arrErrValidation As ArrayList
-                arrErrValidation = New ArrayList
                 ' checkXML validates every article added so far. The earlier ones already
                 ' passed, so a failure belongs to the row just added. The error list itself is
                 ' not returned from this method.
@@ -1507,7 +1505,7 @@ finbuc:
             ' columns A to Z. Only the column number from existsinExcel is used, so they are
             ' expected on sheet 1. A field that is not found gives index -1, and the empty
             ' Catch leaves that sheet's key columns unfinished.
-            Dim abcarr As String = New String("ABCDEFGHIJKLMNOPQRSTUVWXYZ")
+            Dim abcarr As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
             Dim iGTIN As Integer = existsinExcel(oSheet, "TradeItemIdentification", "gtin", 1)
             Dim iINFP As Integer = existsinExcel(oSheet, "InformationProviderOfTradeItem", "informationProvider", 1)
             Dim iMCC As Integer = existsinExcel(oSheet, "TargetMarketInformation", "targetMarketCountryCode", 1)

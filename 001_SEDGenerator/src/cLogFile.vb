@@ -32,7 +32,7 @@ Public Class cLogFile
 
         'Log creation date/time
 
-        sLogFormat = System.DateTime.Now.ToShortDateString().ToString + " " + System.DateTime.Now.ToLongTimeString().ToString + " ==> "
+        sLogFormat = System.DateTime.Now.ToShortDateString() + " " + System.DateTime.Now.ToLongTimeString() + " ==> "
 
         'Log error
         sw.WriteLine(sLogFormat & sErrMsg)

@@ -28,7 +28,7 @@ Public Class cXSL
             flujoSalida.WriteLine("<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform"">")
             flujoSalida.WriteLine("<xsl:output method=""text"" encoding=""UTF-8""/>")
             flujoSalida.Write("<xsl:template match=""/FicheroSED"">")
-            Dim first As Object
+            Dim first As Boolean
             Dim lblTemp As String
             Dim rango As String
             first = True

@@ -55,9 +55,6 @@ Public Class frmConfig
         m_xmlext = New XmlDocument
         m_xmlext.Load(Application.UserAppDataPath + "/" + cConst.CONST_FILE_SEDS)
         RootNodeLang = m_xmlext.DocumentElement
-        nodeslist = RootNodeLang.SelectNodes("Extension[Type='Extension']")
-
-        RootNodeLang = m_xmlext.DocumentElement
         nodeslist = RootNodeLang.SelectNodes("Extension[Type='Profile']")
 
         Dim tmp As New cParams
@@ -105,7 +102,6 @@ Public Class frmConfig
         Dim fsedsDocument As XmlDocument = New XmlDocument()
         fsedsDocument.Load(m_baseDataPath + cConst.CONST_FILE_SEDS)
         Dim RootNodeFsed As XmlElement = fsedsDocument.DocumentElement
-        RootNodeFsed = fsedsDocument.DocumentElement
 
         If Me.ComBoxIdioma.SelectedIndex > 0 Then m_pa.language = m_xmllang.DocumentElement.SelectSingleNode("Language[Name='" + Me.ComBoxIdioma.Text + "']/ID").InnerText.Trim()
         m_pa.GDSNProfile = ""
@@ -126,7 +122,6 @@ Public Class frmConfig
         Dim rfiles As New cRelatedFiles
         arr = New ArrayList
 
-        Dim cont As Integer = 1
         For Each nodo As TreeNode In TreeViewFields.Nodes
             ' Mandatory (WhiteSmoke) nodes are not stored as options. Group nodes count only when
             ' tagged with their name (optiongroup).
@@ -265,7 +260,6 @@ Public Class frmConfig
         Dim id As String
         Dim where As Int32
         profiles = m_pa.GDSNProfile
-        where = 0
         where = profiles.IndexOf(";")
         If where = -1 Then
             Dim _fileOrig As New FileInfo(m_baseDataPath + cConst.CONST_FILE_SEDCOMUN)
@@ -298,7 +292,7 @@ Public Class frmConfig
                     ElseIf list.Count > 1 Then
                         Throw New Exception("Fichero de configuración de perfiles erroneo.")
                     Else
-                        Dim nodeScheme As XmlNode = DirectCast(list.Item(0), XmlNode).SelectSingleNode("File")
+                        Dim nodeScheme As XmlNode = list.Item(0).SelectSingleNode("File")
                         Dim schema As New CSchema(Me.m_baseDataPath + cConst.CONST_BASE_DIR + nodeScheme.InnerText.Trim)
                         Dim arr As ArrayList
                         arr = schema.getMandatoryFields(True)
@@ -646,7 +640,6 @@ Public Class frmConfig
     End Sub
 
     Private Sub loadArrTemp()
-        Dim cont As Integer = 1
         For Each nodo As TreeNode In TreeViewFields.Nodes
             If nodo.Checked And Not nodo.BackColor = Color.WhiteSmoke Then
                 Try

@@ -54,9 +54,7 @@ Public Class frmDeleteList
 
     Private Sub ButSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButSave.Click
 
-        Dim iCount As Int32
         Dim TV1, TV2 As TreeNode
-        iCount = 1
 
         For Each TV1 In TreeViewFields.Nodes
             For Each TV2 In TV1.Nodes

@@ -167,10 +167,9 @@ Public Class frmParent
                 worker.ReportProgress(20, "Revisando perfiles")
             End If
             If param.GDSNProfile.Trim.Length > 0 Then
-                Dim pos As Integer = 0
+                Dim pos As Integer
                 Dim arrProfileTmp As String
                 arrProfileTmp = param.GDSNProfile
-                pos = 0
                 pos = arrProfileTmp.IndexOf(";")
                 While pos > 0
                     Dim id As String = arrProfileTmp.Substring(0, pos)
@@ -394,7 +393,6 @@ Public Class frmParent
             xml.Load(m_baseDataPath & cConst.CONST_FILE_XML)
 
             worker.ReportProgress(20, "Validando contra esquema")
-            arrErr = New ArrayList
             arrErr = sc.checkXML(xml)
             If arrErr.Count > 0 Or msgError.Length > 0 Then
                 worker.ReportProgress(100, "")
@@ -427,7 +425,7 @@ Public Class frmParent
                 param = param.LoadParam()
                 Dim arrProfile() As String = Nothing
                 Try
-                    arrProfile = param.GDSNProfile.Split(CStr(";").ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+                    arrProfile = param.GDSNProfile.Split(";".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                 Catch ex As Exception
 
                 End Try
@@ -437,7 +435,7 @@ Public Class frmParent
                     Try
                         Dim arrProfileFormula() As String
                         If Not xNodeFormula.Attributes("Extensions") Is Nothing Then
-                            arrProfileFormula = xNodeFormula.Attributes("Extensions").Value.Split(CStr(",").ToCharArray, StringSplitOptions.RemoveEmptyEntries)
+                            arrProfileFormula = xNodeFormula.Attributes("Extensions").Value.Split(",".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                         Else
                             arrProfileFormula = Nothing
                         End If

@@ -47,7 +47,6 @@ Public Class frmTreeFields
     Private Sub guardarTree()
         Dim profile As New ArrayList
         Dim l_param As cParams
-        Dim nodeIndex As Integer = 1
         For Each nodeGroup As TreeNode In TreeViewFields.Nodes
             For Each nodeField As TreeNode In nodeGroup.Nodes
                 If nodeField.Checked Then
